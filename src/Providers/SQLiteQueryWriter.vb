@@ -114,9 +114,10 @@ Public Class SQLiteQueryWriter
         ' DateTime as Integer transformation 
         If PropertyType Is GetType(DateTime) AndAlso ColumnType Is GetType(Int64) Then
             Dim origin As New DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc)
-            ' Seconds since 1970-01-01 UTC. For example, 1970-01-02 00:00:00 gives 86400.
+            ' Seconds since 1970-01-01 UTC. For example, 1970-01-02 00:00:00 UTC gives 86400; a
+            ' local or unspecified time is taken as local and converted to UTC first.
             ' Truncation drops the fraction toward zero.
-            Dim DiffSeconds As Double = (CDate(ColumnValue) - origin).TotalSeconds
+            Dim DiffSeconds As Double = (CDate(ColumnValue).ToUniversalTime() - origin).TotalSeconds
             Dim DiffTrunc As Double = Math.Truncate(DiffSeconds)
             Return DiffTrunc.ToString()
         End If
