@@ -110,7 +110,7 @@ Public Class SQLiteQueryBuilder
             Case GetType(String) : Return $"'{Replace(CType(ColumnValue, String), "'", "''")}'"
             ' The year-first layout keeps stored text sorting in date order; fractions of a second
             ' are dropped.
-            Case GetType(DateTime) : Return $"'{CType(ColumnValue, DateTime).ToString("yyyy-MM-dd HH:mm:ss")}'"
+            Case GetType(DateTime) : Return $"'{CType(ColumnValue, DateTime).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)}'"
             ' Invariant culture keeps "." as the decimal separator on any locale, so 3.5 stays 3.5
             ' and never becomes 3,5. Single and Double pass through Decimal first.
             Case GetType(Single), GetType(Double), GetType(Decimal) : Return CType(ColumnValue, Decimal).ToString(Globalization.CultureInfo.InvariantCulture)

@@ -62,12 +62,14 @@ Public Class QueryTests
     End Sub
 
     <Fact>
-    Public Sub DecimalLiteralsKeepADotUnderACommaCulture()
+    Public Sub LiteralsKeepADotAndAColonUnderAFinnishCulture()
         Dim Saved = CultureInfo.CurrentCulture
-        CultureInfo.CurrentCulture = New CultureInfo("de-DE")
+        CultureInfo.CurrentCulture = New CultureInfo("fi-FI")
         Try
             Assert.Equal("1234.5", New SQLiteQueryBuilder().GetFormatColumnValue(GetType(Double), 1234.5))
             Assert.Equal("0.00001", New SQLiteQueryWriter().GetColumnValue(0.00001, GetType(Double), GetType(Double)))
+            Assert.Equal("'2024-05-06 07:08:09'", New SQLiteQueryBuilder().GetFormatColumnValue(GetType(DateTime), New DateTime(2024, 5, 6, 7, 8, 9)))
+            Assert.Equal("'2024-05-06 07:08:09'", New SQLiteQueryWriter().GetColumnValue(New DateTime(2024, 5, 6, 7, 8, 9), GetType(String), GetType(DateTime)))
         Finally
             CultureInfo.CurrentCulture = Saved
         End Try

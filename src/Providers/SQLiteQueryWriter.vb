@@ -108,7 +108,7 @@ Public Class SQLiteQueryWriter
         If PropertyType Is GetType(DateTime) AndAlso ColumnType Is GetType(String) Then
             ' This is the format the reader parses back. It has no fractional part, so
             ' milliseconds are dropped.
-            Return String.Format("'{0}'", CDate(ColumnValue).ToString("yyyy-MM-dd HH:mm:ss"))
+            Return String.Format("'{0}'", CDate(ColumnValue).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture))
         End If
 
         ' DateTime as Integer transformation 
