@@ -34,9 +34,7 @@ Public Class SQLiteQueryReader
         If PropertyType Is GetType(Boolean) AndAlso (ColumnType Is GetType(Integer) OrElse ColumnType Is GetType(Int64)) Then
             Dim VarInt As Integer = ColumnValue
             ' Only 1 maps to True. A stored 0, 2 or -1 all read as False.
-            Dim VarBool As Boolean = If(VarInt = 1, True, False)
-
-            Return VarBool
+            Return VarInt = 1
         End If
 
         Return ColumnValue
