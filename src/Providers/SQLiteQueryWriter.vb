@@ -118,8 +118,7 @@ Public Class SQLiteQueryWriter
             ' local or unspecified time is taken as local and converted to UTC first.
             ' Truncation drops the fraction toward zero.
             Dim DiffSeconds As Double = (CDate(ColumnValue).ToUniversalTime() - origin).TotalSeconds
-            Dim DiffTrunc As Double = Math.Truncate(DiffSeconds)
-            Return DiffTrunc.ToString()
+            Return Math.Truncate(DiffSeconds).ToString()
         End If
 
         ' Boolean as Integer transformation 
