@@ -1,6 +1,3 @@
-Imports System.Dynamic
-Imports System.Linq.Expressions
-
 Namespace Extensions
 
     ''' <summary>
